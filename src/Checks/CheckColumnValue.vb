@@ -75,7 +75,7 @@ Namespace Checks
           ' Only the first relation whose parent table has this name is used.
           For Each relation As DataRelation In row.Table.ParentRelations
             If relation.ParentTable.TableName = tableName Then
-              row = row.GetParentRow(tableName)
+              row = row.GetParentRow(relation)
               parentRowFound = True
               Exit For
             End If

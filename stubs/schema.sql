@@ -1,0 +1,6 @@
+-- Stand-in for the ERP host: the tables that the actions read and its services write.
+CREATE TABLE ESFIDocumentDirectory (fDocumentGID BLOB PRIMARY KEY, DocumentClass INTEGER NOT NULL, ADCode TEXT);
+CREATE TABLE ESFIDocumentCash (GID BLOB PRIMARY KEY, Printed INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE ESFIDocumentStock (GID BLOB PRIMARY KEY, Printed INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE ESFIDocumentTrade (GID BLOB PRIMARY KEY, Printed INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE ESFIDocumentAdjustment (GID BLOB PRIMARY KEY, Printed INTEGER NOT NULL DEFAULT 0);
