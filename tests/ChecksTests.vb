@@ -1,6 +1,7 @@
 Imports Telroro.Tests.Actions.Checks
 
 Public Class CheckColumnValueTests
+  Private Shared ReadOnly LineGuid As Guid = Guid.NewGuid()
   Private heap As Dictionary(Of String, Object)
   Private headerRow As DataRow
   Private lineRow As DataRow
@@ -16,11 +17,12 @@ Public Class CheckColumnValueTests
     line.Columns.Add("ID", GetType(Integer))
     line.Columns.Add("HeaderID", GetType(Integer))
     line.Columns.Add("Qty", GetType(Decimal))
+    line.Columns.Add("G", GetType(Guid))
     line.PrimaryKey = {line.Columns("ID")}
     data.Relations.Add("FK_Header_Line", header.Columns("ID"), line.Columns("HeaderID"))
     headerRow = header.Rows.Add(1, "H1")
     header.Rows.Add(2, DBNull.Value)
-    lineRow = line.Rows.Add(10, 1, 2D)
+    lineRow = line.Rows.Add(10, 1, 2D, LineGuid)
     heap = New Dictionary(Of String, Object) From {{"contextDataSet", data}, {"contextRow", lineRow}}
   End Sub
 
@@ -32,6 +34,8 @@ Public Class CheckColumnValueTests
   Public Sub ChecksAColumnOfTheContextRow()
     Check("columnName", "Qty", "columnValue", "2")
     Assert.Throws(Of AssertionException)(Sub() Check("columnName", "Qty", "columnValue", "3"))
+    Check("columnName", "G", "columnValue", LineGuid.ToString())
+    Assert.Throws(Of AssertionException)(Sub() Check("columnName", "G", "columnValue", Guid.NewGuid().ToString()))
   End Sub
 
   <Test>
@@ -94,6 +98,7 @@ Public Class CheckDataSetColumnValuesTests
   <Test>
   Public Sub ComparesTablesRowByRowAndNamesTheDifference()
     Check("<ID>2</ID><Name>b</Name><Done>false</Done>")
+    Check("<ID>2</ID><Name>b</Name><Amount></Amount><Done>0</Done>")
     Dim failure = Assert.Throws(Of ApplicationException)(Sub() Check("<ID>2</ID><Name>c</Name>"))
     Assert.AreEqual("Value differentiation: Table:T Row:2 Column:Name", failure.Message)
     Assert.Throws(Of ApplicationException)(Sub() Check("<ID>2</ID><Amount>3</Amount>"))
@@ -124,7 +129,8 @@ Public Class CheckExceptionMessageTests
 End Class
 
 Public Class CheckVariableValueTests
-  Private ReadOnly heap As New Dictionary(Of String, Object) From {{"count", 5L}, {"when", New DateTime(2000, 1, 31)}, {"nothing", DBNull.Value}}
+  Private Shared ReadOnly SomeGuid As Guid = Guid.NewGuid()
+  Private ReadOnly heap As New Dictionary(Of String, Object) From {{"count", 5L}, {"when", New DateTime(2000, 1, 31)}, {"nothing", DBNull.Value}, {"id", SomeGuid}}
 
   Private Sub Check(ByVal name As String, ByVal theOperator As String, ByVal value As String)
     Run(New CheckVariableValue(Nothing, heap, MakeParams("variableName", name, "operator", theOperator, "variableValue", value)))
@@ -138,6 +144,8 @@ Public Class CheckVariableValueTests
     Check("count", ">", "4")
     Check("count", ">=", "5")
     Check("when", "<", "2000-02-01")
+    Check("id", "=", SomeGuid.ToString())
+    Assert.Throws(Of AssertionException)(Sub() Check("id", "=", Guid.NewGuid().ToString()))
     Assert.Throws(Of AssertionException)(Sub() Check("count", "=", "6"))
     Assert.Throws(Of AssertionException)(Sub() Check("count", "<", "5"))
     Assert.Throws(Of AssertionException)(Sub() Check("count", ">", "5"))

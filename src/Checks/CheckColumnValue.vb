@@ -206,12 +206,11 @@ Namespace Checks
             Assert.AreEqual(CDate(columnValue), DBNull.Value)
           End If
         ElseIf col.DataType Is GetType(System.Guid) Then
-          ' The expected value must already be a Guid, because a string parameter is not parsed
-          ' here, unlike in AssignColumnValue.
+          ' The expected value is text, from the parameter or the heap, and is parsed as a Guid.
           If Not row.IsNull(col) Then
-            Assert.AreEqual(CType(columnValue, System.Guid), CType(row(col), System.Guid))
+            Assert.AreEqual(New Guid(CStr(columnValue)), CType(row(col), System.Guid))
           Else
-            Assert.AreEqual(CType(columnValue, System.Guid), DBNull.Value)
+            Assert.AreEqual(New Guid(CStr(columnValue)), DBNull.Value)
           End If
         End If
       End If

@@ -115,7 +115,7 @@ Public Class CheckDataSetColumnValues
 								ElseIf CStr(expectedValue) = "" Then
 
 									'Consider empty string the same as DBNull
-									Assert.AreEqual(String.Empty, contextDataRow.Item(contextDataColumn))
+									Assert.AreEqual(String.Empty, If(contextDataRow.IsNull(contextDataColumn), String.Empty, contextDataRow.Item(contextDataColumn)))
 
 								Else
 

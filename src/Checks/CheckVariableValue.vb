@@ -84,7 +84,7 @@ Public Class CheckVariableValue
 						' invariant parsing in CheckDataSetColumnValues.
 						Assert.AreEqual(CDate(expectedValue), CDate(actualVariableValue))
 					ElseIf actualVariableValue.GetType Is GetType(Guid) Then
-						Assert.AreEqual(CType(expectedValue, Guid), CType(actualVariableValue, Guid))
+						Assert.AreEqual(New Guid(CStr(expectedValue)), CType(actualVariableValue, Guid))
 					End If
 				End If
 
