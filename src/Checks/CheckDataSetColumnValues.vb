@@ -64,25 +64,25 @@ Public Class CheckDataSetColumnValues
 
 		' An expected table with no table of the same name in the context DataSet is skipped
 		' without any error.
-		For Each contextDataTable As DataTable In expectedDataSet.Tables
-			If contextDataSet.Tables.Contains(contextDataTable.TableName) Then
+		For Each expectedDataTable As DataTable In expectedDataSet.Tables
+			If contextDataSet.Tables.Contains(expectedDataTable.TableName) Then
 
-				Dim dtc As DataTable = contextDataSet.Tables(contextDataTable.TableName)
+				Dim contextDataTable As DataTable = contextDataSet.Tables(expectedDataTable.TableName)
 				' Row N of the expected table is compared with row N of the context table. The
 				' context table must have at least as many rows, and any extra context rows are
 				' not checked.
-				For rowIndex As Integer = 0 To contextDataTable.Rows.Count - 1
+				For rowIndex As Integer = 0 To expectedDataTable.Rows.Count - 1
 
 					'Acquire the rows
-					Dim expectedDatarow As DataRow = contextDataTable.Rows(rowIndex)
-					Dim contextDataRow As DataRow = dtc.Rows(rowIndex)
+					Dim expectedDataRow As DataRow = expectedDataTable.Rows(rowIndex)
+					Dim contextDataRow As DataRow = contextDataTable.Rows(rowIndex)
 
-					For Each expectedDataColumn As DataColumn In contextDataTable.Columns
+					For Each expectedDataColumn As DataColumn In expectedDataTable.Columns
 						'Differentiate check according to datatype
-						If dtc.Columns.Contains(expectedDataColumn.ColumnName) Then
+						If contextDataTable.Columns.Contains(expectedDataColumn.ColumnName) Then
 
 							Dim columnName As String = expectedDataColumn.ColumnName
-							Dim contextDataColumn As DataColumn = dtc.Columns(columnName)
+							Dim contextDataColumn As DataColumn = contextDataTable.Columns(columnName)
 
 							If contextDataColumn.DataType Is GetType(Guid) AndAlso excludeGuidTypeColumns = True Then
 								'Skip those Guid Datatype columns
@@ -103,7 +103,7 @@ Public Class CheckDataSetColumnValues
 
 							' ReadXml without a schema infers String columns, so expected values
 							' arrive as text and are converted to the context column's type below.
-							Dim expectedValue As Object = expectedDatarow.Item(expectedDataColumn)
+							Dim expectedValue As Object = expectedDataRow.Item(expectedDataColumn)
 
 							Try
 								' An element missing from a row of the expected XML is read as
@@ -162,7 +162,7 @@ Public Class CheckDataSetColumnValues
 							Catch ex As Exception
 								' Wraps the failure with its location and reports the row number
 								' one-based. For example, rowIndex 0 is reported as "Row:1".
-								Throw New ApplicationException(String.Format("Value differentiation: Table:{0} Row:{1} Column:{2}", contextDataTable.TableName, rowIndex + 1, expectedDataColumn.ColumnName), ex)
+								Throw New ApplicationException(String.Format("Value differentiation: Table:{0} Row:{1} Column:{2}", expectedDataTable.TableName, rowIndex + 1, expectedDataColumn.ColumnName), ex)
 							End Try
 						End If
 					Next
