@@ -32,14 +32,14 @@ Public Class CheckExceptionMessage
             Throw New ApplicationException("Expected exception was not found in heap.")
         End If
 
-        Dim expectionException As Exception = Me.GetFromHeap("expectedException")
+        Dim expectedException As Exception = Me.GetFromHeap("expectedException")
 
-        Dim concatExceptionMessages As String = join_messages(expectionException, GetType(Exception))
+        Dim concatExceptionMessages As String = JoinMessages(expectedException, GetType(Exception))
 
         ' When there is no match, the stored exception itself is rethrown so the real failure is
         ' reported. An empty "message" matches any chain.
         If Not concatExceptionMessages.Contains(exceptionMessageContains) Then
-            Throw expectionException
+            Throw expectedException
         End If
 
 	End Sub
@@ -48,7 +48,7 @@ Public Class CheckExceptionMessage
     ''' Walks from the outer exception inward, skipping empty messages and joining the rest with
     ''' newlines. Passing GetType(Exception) accepts every exception in the chain.
     ''' </summary>
-    Private Function join_messages(ByVal ex As Exception, ByVal type As Type) As String
+    Private Function JoinMessages(ByVal ex As Exception, ByVal type As Type) As String
         Dim sb = New System.Text.StringBuilder()
         While ex IsNot Nothing
             If type.IsInstanceOfType(ex) And ex.Message <> "" Then
