@@ -16,7 +16,7 @@ Public Class CheckVariableValue
 
 	Public Overrides Sub Execute()
 
-		Dim expectedVariableValue As Object = Nothing
+		Dim expectedValue As Object = Nothing
 		Dim variableName As String = String.Empty
 
 		Dim theOperator As String = String.Empty
@@ -28,7 +28,7 @@ Public Class CheckVariableValue
 				Case "variableValue"
 					' The expected value is kept as an Object. How it is converted depends only on
 					' the runtime type of the value in the heap.
-					expectedVariableValue = param.ParamValue
+					expectedValue = param.ParamValue
 				Case "operator"
 					If CStr(param.ParamValue) <> String.Empty Then
 						theOperator = param.ParamValue
@@ -39,7 +39,6 @@ Public Class CheckVariableValue
 
 		'Acquire the value from the heap
 		Dim actualVariableValue As Object = Me.GetFromHeap(variableName)
-		Dim expectedValue As Object = expectedVariableValue
 
 		Select Case theOperator
 
