@@ -62,7 +62,7 @@ Namespace Checks
         End Select
       Next
 
-      '#1 Get the row
+      'Get the row
       'The row for which a check will occur is the context row of the heap, its parent row in table "tableName", or the row of that table found by the key in variable "variableName".
       Dim row As DataRow = Nothing
       ' A tableName naming a parent table of the context row takes precedence over a key lookup.
@@ -163,13 +163,13 @@ Namespace Checks
             'convert a string "True" to a Byte 1 and a string "False" to a Byte 0
             If CStr(columnValue).ToUpper() = "true".ToUpper() Then
               If Not row.IsNull(col) Then
-                Assert.AreEqual(CInt(CByte(1)), CInt(CByte(row(col))))
+                Assert.AreEqual(1, CInt(CByte(row(col))))
               Else
                 Assert.AreEqual(CByte(1), DBNull.Value)
               End If
             ElseIf CStr(columnValue).ToUpper() = "false".ToUpper() Then
               If Not row.IsNull(col) Then
-                Assert.AreEqual(CInt(CByte(0)), CInt(CByte(row(col))))
+                Assert.AreEqual(0, CInt(CByte(row(col))))
               Else
                 Assert.AreEqual(CByte(0), DBNull.Value)
               End If

@@ -41,7 +41,7 @@ Public Class MarkDocumentAsNotPrinted
 			cancelService = CType(ESProxySession.ESInstanceType("Telroro.ERP.Financials.DS.DocumentCancelActionService"), DocumentCancelActionService)
 			' The service must get the test session's context before the call, so that it works
 			' inside that session.
-			CType(cancelService, BLL.ESTransactionalService).ESSessionCtx = Me.session.SessionCtx
+			cancelService.ESSessionCtx = Me.session.SessionCtx
 			cancelService.MarkDocAsPrinted(documentGID, Me.GetDocumentDataTableName(documentGID), Me.GetDocumentCode(documentGID), 0)
 		Finally
 			' The service is disposed even when the call throws.
