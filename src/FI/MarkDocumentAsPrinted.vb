@@ -27,11 +27,11 @@ Namespace FI
         End Sub
 
         Private Sub DocumentMarkAsPrintedAction(documentGID As Guid)
-            Using lMarkDocumentAsPrinted = CType(ESProxySession.ESInstanceType("Telroro.ERP.Financials.DS.DocumentCancelActionService"), Telroro.ERP.Financials.DS.DocumentCancelActionService)
+            Using cancelService = CType(ESProxySession.ESInstanceType("Telroro.ERP.Financials.DS.DocumentCancelActionService"), Telroro.ERP.Financials.DS.DocumentCancelActionService)
                 ' The session context must be set before the call so the marking runs within the
                 ' current user's session.
-                lMarkDocumentAsPrinted.ESSessionCtx = session.SessionCtx
-                lMarkDocumentAsPrinted.MarkDocAsPrinted(documentGID, GetDocumentDataTableName(documentGID), GetDocumentCode(documentGID), 1)
+                cancelService.ESSessionCtx = session.SessionCtx
+                cancelService.MarkDocAsPrinted(documentGID, GetDocumentDataTableName(documentGID), GetDocumentCode(documentGID), 1)
 
             End Using
         End Sub
