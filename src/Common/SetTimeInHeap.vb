@@ -23,7 +23,7 @@ Public Class SetTimeInHeap
 		Next
 
 		'Set variable Time in context
-        Me.SetInHeap(variableName, CDec(DateTime.Now.Ticks / TimeSpan.TicksPerSecond * 1000))
+        Me.SetInHeap(variableName, CDec(DateTime.Now.Ticks / TimeSpan.TicksPerSecond * TimeSpan.MillisecondsPerSecond))
 
 	End Sub
 End Class
